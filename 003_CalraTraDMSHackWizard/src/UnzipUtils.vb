@@ -102,8 +102,9 @@ Public Class UnzipUtils
 
     Private Function IsInsideFolder(ByVal BaseFolder As String, ByVal TargetPath As String) As Boolean
         Dim sBase As String = Path.GetFullPath(BaseFolder)
-        ' The trailing separator stops "C:\App" from matching "C:\AppOld\x".
-        If Not sBase.EndsWith("\") Then sBase = sBase & "\"
+        ' The trailing separator stops "C:\App" from matching "C:\AppOld\x". GetFullPath gives the
+        ' platform's separator, so that is the one appended.
+        If Not sBase.EndsWith(Path.DirectorySeparatorChar) Then sBase = sBase & Path.DirectorySeparatorChar
         ' GetFullPath resolves ".." first, so "C:\App\..\x" is compared as "C:\x". The comparison
         ' ignores case, as Windows paths do.
         Return Path.GetFullPath(TargetPath).StartsWith(sBase, StringComparison.OrdinalIgnoreCase)
