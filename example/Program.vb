@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>
 ''' Runs one job of each part, from the repository's root, on the stand-ins the README names.
 ''' </summary>

@@ -3,9 +3,6 @@
 ' environment variable WMI_STANDIN. Elements are named by WMI class, their attributes are the
 ' properties, and nesting is the association (a Win32_DiskDrive holds its Win32_DiskPartition
 ' elements, each of which holds its Win32_LogicalDisk elements).
-Imports System.Dynamic
-Imports System.Text.RegularExpressions
-Imports System.Xml.Linq
 
 ''' <summary>
 ''' In the global namespace, so an unqualified GetObject binds here ahead of Microsoft.VisualBasic's.

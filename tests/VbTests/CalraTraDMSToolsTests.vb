@@ -1,8 +1,3 @@
-Imports System.IO
-Imports CalraTra.DMSManager
-Imports CalraTra.DMSTools
-Imports Xunit
-
 ' PrintPlaylists writes to the console, which these tests read back.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 

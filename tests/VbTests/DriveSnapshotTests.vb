@@ -1,7 +1,3 @@
-Imports System.IO
-Imports CyriVia
-Imports Xunit
-
 Public Class DriveSnapshotTests
 
     ' A USB disk with two partitions, one without a logical disk; a disk with no partitions; a

@@ -1,8 +1,3 @@
-Imports System.IO
-Imports CalraTra.DMS_Hack_Wizard
-Imports ICSharpCode.SharpZipLib.Zip
-Imports Xunit
-
 Public Class UnzipUtilsTests
 
     ' The code joins paths with "\", which MONO_IOMAP=all maps on Linux. ZIPFile compares each
