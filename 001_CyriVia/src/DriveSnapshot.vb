@@ -2,8 +2,8 @@ Option Strict Off
 Option Explicit On 
 
 ''' <summary>
-''' Holds the most recent disk snapshot in Attached_Disks and answers lookups against it. Every
-''' lookup method needs a snapshot taken first.
+''' Holds the most recent disk snapshot in Attached_Disks and answers lookups against it. The
+''' lookup methods find nothing while it holds no entry.
 ''' </summary>
 Public Class DriveSnapshot
 
@@ -43,9 +43,9 @@ Public Class DriveSnapshot
         Try
 
         If LogFile > "" Then
-                Dim SWO As System.IO.StreamWriter = New System.IO.StreamWriter(LogDir & LogFile, True)
-                SWO.WriteLine(LogText)
-                SWO.Close()
+                Using SWO As System.IO.StreamWriter = New System.IO.StreamWriter(LogDir & LogFile, True)
+                    SWO.WriteLine(LogText)
+                End Using
             End If
 
         Catch objException As Exception
@@ -352,8 +352,10 @@ Public Class DriveSnapshot
 
         Dim DiskID As String = ""
 
-        ' Starts at slot 1 because slot 0 is never filled. If no snapshot has been taken,
-        ' Attached_Disks is Nothing and this line throws outside the Try.
+        ' Without a snapshot entry, for example after a failed snapshot, nothing can match.
+        If Attached_Disks Is Nothing Then Return DiskID
+
+        ' Starts at slot 1 because slot 0 is never filled.
         For counter As Integer = Attached_Disks.GetLowerBound(0) + 1 To Attached_Disks.GetUpperBound(0)
 
             Try
@@ -382,6 +384,8 @@ Public Class DriveSnapshot
     Public Function GetPhtSysDrive(ByVal DiskID As String) As String
 
         Dim DriveLetter As String = ""
+
+        If Attached_Disks Is Nothing Then Return DriveLetter
 
         For counter As Integer = Attached_Disks.GetLowerBound(0) + 1 To Attached_Disks.GetUpperBound(0)
 
@@ -415,6 +419,8 @@ Public Class DriveSnapshot
     Public Function GetPhtDtaDrive(ByVal DiskID As String) As String
 
         Dim DriveLetter As String = ""
+
+        If Attached_Disks Is Nothing Then Return DriveLetter
 
         ' Starts at slot 0, whose empty drive letter makes DriveInfo throw. The Try swallows that
         ' and moves on to the next entry.

@@ -21,7 +21,7 @@ Public Class UnzipUtils
     ''' </summary>
     Public Function Unzip(ByVal ZipFile As String, ByVal UnzipToFolder As String) As String
 
-        Dim zipStream As New ZipInputStream(File.OpenRead(ZipFile))
+        Dim zipStream As ZipInputStream = Nothing
         Dim zippedFile As ZipEntry
         Dim UnzippedStream As System.IO.BinaryWriter = Nothing
         Dim UnzipToStream As System.IO.FileStream = Nothing
@@ -31,6 +31,8 @@ Public Class UnzipUtils
         Dim iCurByte As Integer
 
         Try
+
+            zipStream = New ZipInputStream(File.OpenRead(ZipFile))
 
             Do
 
@@ -67,9 +69,10 @@ Public Class UnzipUtils
 
                     ' A VB array bound of 2048 gives 2049 bytes per block.
                     Dim sByteBlock(2048) As Byte
-                    ' The declared size only decides whether the first read happens. After that,
-                    ' the loop ends when Read returns 0.
-                    Do While iCurByte > 0
+                    ' The declared size only decides whether the first read happens: an empty entry
+                    ' skips it, and an unknown size (-1, for entries written as a stream) reads too.
+                    ' After that, the loop ends when Read returns 0.
+                    Do While iCurByte <> 0
                         iCurByte = zipStream.Read(sByteBlock, 0, sByteBlock.Length)
                         UnzippedStream.Write(sByteBlock, 0, iCurByte)
                         RaiseEvent Extracting()
@@ -149,11 +152,16 @@ Public Class UnzipUtils
 
                         sSubFolder = sSubFolder.Replace("\", "/")
 
-                        sLevel = sSubFolder
+                        ' The folder entry is written once, for the first file of each folder.
+                        If sSubFolder <> sLevel Then
 
-                        Dim folderEntry As ZipEntry = New ZipEntry(sSubFolder)
+                            sLevel = sSubFolder
 
-                        stream.PutNextEntry(folderEntry)
+                            Dim folderEntry As ZipEntry = New ZipEntry(sSubFolder)
+
+                            stream.PutNextEntry(folderEntry)
+
+                        End If
 
                     End If
 
@@ -164,15 +172,15 @@ Public Class UnzipUtils
 
                     stream.PutNextEntry(entry)
 
-                    Dim File As System.IO.FileStream = System.IO.File.OpenRead(filename)
-                    ' Starts at 1 so the first read happens.
-                    Dim i As Integer = 1
-                    Dim bytes(2048) As Byte
-                    Do While i > 0
-                        i = File.Read(bytes, 0, bytes.Length)
-                        stream.Write(bytes, 0, i)
-                    Loop
-                    File.Close()
+                    Using File As System.IO.FileStream = System.IO.File.OpenRead(filename)
+                        ' Starts at 1 so the first read happens.
+                        Dim i As Integer = 1
+                        Dim bytes(2048) As Byte
+                        Do While i > 0
+                            i = File.Read(bytes, 0, bytes.Length)
+                            stream.Write(bytes, 0, i)
+                        Loop
+                    End Using
 
                 Next  'filename
 

@@ -29,9 +29,10 @@ namespace PellarioPartition
             //////////////////////////////////////////////////////////
             if (DiskHandle != null)
             {
-                // The handle is not set back to null after closing, so a second call would close
-                // the same value again; the result of the close call is not checked.
+                // The handle is set back to null, so a second call closes nothing; the result of
+                // the close call is not checked.
                 Module1.CloseHandle(DiskHandle);
+                DiskHandle = null;
             }
             // Always returns 1, whether or not a handle was open.
             return (1);

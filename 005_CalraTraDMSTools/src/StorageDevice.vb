@@ -231,6 +231,9 @@ Public Class StorageDevice
        Else
            crvr.PrintReport()
        End If
+       ' The form with its viewer, and the report, are released once shown or printed.
+       myForm.Dispose()
+       myRpt.Close()
    End Sub
 
 End Class

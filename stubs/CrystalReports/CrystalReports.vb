@@ -13,6 +13,11 @@ Namespace CrystalDecisions.CrystalReports.Engine
             _DataSource = Value
         End Sub
 
+        ' Releases the report, which here is its data source.
+        Public Sub Close()
+            _DataSource = Nothing
+        End Sub
+
     End Class
 
 End Namespace

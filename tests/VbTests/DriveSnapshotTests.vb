@@ -49,9 +49,13 @@ Public Class DriveSnapshotTests
     End Sub
 
     <Fact>
-    Public Sub MissingStandInFileComesBackAsTheMessage()
+    Public Sub MissingStandInFileComesBackAsTheMessageAndLookupsFindNothing()
         Environment.SetEnvironmentVariable("WMI_STANDIN", LogDir & "none.xml")
-        Assert.Contains("none.xml", New DriveSnapshot().TakeDriveSnapshot(LogDir, "log.txt"))
+        Dim snapshot As New DriveSnapshot()
+        Assert.Contains("none.xml", snapshot.TakeDriveSnapshot(LogDir, "log.txt"))
+        Assert.Equal("", snapshot.GetDMSDiskID("E:"))
+        Assert.Equal("", snapshot.GetPhtSysDrive("1"))
+        Assert.Equal("", snapshot.GetPhtDtaDrive("1"))
     End Sub
 
     <Fact>

@@ -37,8 +37,28 @@ Public Class UnzipUtilsTests
         Assert.True(blocks > 0)
     End Sub
 
+    ' A stream that can't seek makes ZipOutputStream write each entry's size after its data, so
+    ' the entry's header gives its size as unknown.
+    Private Class UnseekableStream
+        Inherits MemoryStream
+        Public Overrides ReadOnly Property CanSeek As Boolean = False
+    End Class
+
     <Fact>
-    Public Sub UnzipRefusesAnEntryOutsideTheFolder()
+    Public Sub UnzipRestoresAnEntryOfUnknownSize()
+        Dim streamed As New UnseekableStream()
+        Using zip As New ZipOutputStream(streamed)
+            zip.PutNextEntry(New ZipEntry("s.txt"))
+            zip.Write({83, 84}, 0, 2)
+        End Using
+        Directory.CreateDirectory(Work)
+        File.WriteAllBytes(Work & "s.zip", streamed.ToArray())
+        Assert.Equal("", New UnzipUtils().Unzip(Work & "s.zip", Work & "out"))
+        Assert.Equal("ST", File.ReadAllText(Work & "out\s.txt"))
+    End Sub
+
+    <Fact>
+    Public Sub UnzipRefusesAnEntryOutsideTheFolderAndAMissingArchive()
         Directory.CreateDirectory(Work)
         Using zip As New ZipOutputStream(File.Create(Work & "evil.zip"))
             zip.PutNextEntry(New ZipEntry("../evil.txt"))
@@ -46,6 +66,7 @@ Public Class UnzipUtilsTests
         End Using
         Assert.Contains("lies outside folder", New UnzipUtils().Unzip(Work & "evil.zip", Work & "out"))
         Assert.False(File.Exists(Work & "evil.txt"))
+        Assert.Contains("none.zip", New UnzipUtils().Unzip(Work & "none.zip", Work & "out"))
     End Sub
 
     <Fact>
