@@ -7,7 +7,7 @@ Module Program
         Dim work As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Directory.CreateDirectory(work)
 
-        ' 001: a drive snapshot of the disks in WMI_STANDIN (example/wmi.xml).
+        ' CyriVia: a drive snapshot of the disks in WMI_STANDIN (example/wmi.xml).
         Dim snapshot As New CyriVia.DriveSnapshot()
         Dim disks() As CyriVia.DriveSnapshot.DiskSnapshot = Nothing
         snapshot.TakeDriveSnapshot(work & "/", "snapshot.log", disks)
@@ -16,7 +16,7 @@ Module Program
         Next
         Console.WriteLine("GetDMSDiskID(""E:""): " & snapshot.GetDMSDiskID("E:"))
 
-        ' 002: the CD database control's URL manager.
+        ' CDDBCONTROLLib: the CD database control's URL manager.
         CddbControl.Control.Install()
         Dim manager As New CDDBCONTROLLib.CddbURLManagerClass()
         Dim disc As New CddbControl.Disc()
@@ -26,7 +26,7 @@ Module Program
             Console.WriteLine("Cover URL: " & cover.Href)
         Next
 
-        ' 003: pack example/pack and unpack it into a fresh folder.
+        ' CalraTraDMSHackWizard: pack example/pack and unpack it into a fresh folder.
         Dim zip As New CalraTra.DMS_Hack_Wizard.UnzipUtils()
         Console.WriteLine("ZIPFile: '" & zip.ZIPFile(work & "\", Path.GetFullPath("example/pack") & "\", SearchOption.AllDirectories, "pack.zip") & "'")
         Console.WriteLine("Unzip: '" & zip.Unzip(work & "\pack.zip", work & "\unpacked") & "'")
@@ -34,13 +34,13 @@ Module Program
             Console.WriteLine("Unpacked: " & unpacked)
         Next
 
-        ' 004: format the stand-in image of drive E: as PHTDTA.
+        ' PellarioPartition: format the stand-in image of drive E: as PHTDTA.
         Using image As FileStream = File.Create(Path.Combine(Environment.GetEnvironmentVariable("DRIVE_IMAGES"), "E.img"))
             image.SetLength(40 << 20)
         End Using
         Console.WriteLine("formatDisk(E:, PHTDTA): " & New PellarioPartition.Tools().formatDisk(CSByte(AscW("E"c)), PellarioPartition.Tools.FORMAT_AS_PHTDTA))
 
-        ' 005: a patch list, and a device's album listing.
+        ' CalraTraDMSTools: a patch list, and a device's album listing.
         Dim patchFiles() As String = Nothing
         Call New CalraTra.DMSTools.HackFunctions(work).LoadPatchFileList(New CalraTra.DMSManager.IniFile("example/patch.ini"), patchFiles, work & "/", "patch.log")
         For i As Integer = 1 To patchFiles.GetUpperBound(0)
