@@ -8,7 +8,7 @@ namespace CDDBCONTROLLib
     // Interop.CDDBCONTROLLib.cs implement and take. Each coclass interface shares the Guid of the
     // interface it derives from.
 
-    [ComImport, Guid("21f14183-2de5-42a4-a16c-6ae20f650529"), TypeLibType((short) 4160)]
+    [ComImport, Guid("21f14183-2de5-42a4-a16c-6ae20f650529"), TypeLibType(TypeLibTypeFlags.FDual | TypeLibTypeFlags.FDispatchable)]
 public interface ICddbTracks : IEnumerable
 {
         [DispId(2)]
@@ -24,12 +24,12 @@ public interface CddbTracks : ICddbTracks
 {
 }
 
-    [ComImport, Guid("c7d53df9-0d11-49ab-8d36-a2a56973135d"), TypeLibType((short) 4160)]
+    [ComImport, Guid("c7d53df9-0d11-49ab-8d36-a2a56973135d"), TypeLibType(TypeLibTypeFlags.FDual | TypeLibTypeFlags.FDispatchable)]
 public interface ICddbTrack
 {
 }
 
-    [ComImport, Guid("bb6c7a84-7178-4a3f-93b2-61031ed115e8"), TypeLibType((short) 4160)]
+    [ComImport, Guid("bb6c7a84-7178-4a3f-93b2-61031ed115e8"), TypeLibType(TypeLibTypeFlags.FDual | TypeLibTypeFlags.FDispatchable)]
 public interface ICddbUIOptions
 {
         [DispId(1)]
@@ -47,7 +47,7 @@ public enum CDDBUIFlags
 {
 }
 
-    [ComImport, Guid("e54040db-c9d1-4555-a6f8-9ccbea37b69b"), TypeLibType((short) 4160)]
+    [ComImport, Guid("e54040db-c9d1-4555-a6f8-9ccbea37b69b"), TypeLibType(TypeLibTypeFlags.FDual | TypeLibTypeFlags.FDispatchable)]
 public interface ICddbURL
 {
         [DispId(9)]
@@ -63,7 +63,7 @@ public enum CDDBProperty
 {
 }
 
-    [ComImport, Guid("28870bcf-4d20-4f92-92d7-7c96c97f6de2"), TypeLibType((short) 4160)]
+    [ComImport, Guid("28870bcf-4d20-4f92-92d7-7c96c97f6de2"), TypeLibType(TypeLibTypeFlags.FDual | TypeLibTypeFlags.FDispatchable)]
 public interface ICddbURLList : IEnumerable
 {
         [DispId(3)]
@@ -82,7 +82,7 @@ public interface CddbURLList : ICddbURLList
 {
 }
 
-    [ComImport, Guid("9f75fc30-708f-40dd-b302-854cf0f5cf92"), TypeLibType((short) 4160)]
+    [ComImport, Guid("9f75fc30-708f-40dd-b302-854cf0f5cf92"), TypeLibType(TypeLibTypeFlags.FDual | TypeLibTypeFlags.FDispatchable)]
 public interface ICddbURLTree : IEnumerable
 {
         [return: MarshalAs(UnmanagedType.CustomMarshaler, MarshalType="System.Runtime.InteropServices.CustomMarshalers.EnumeratorToEnumVariantMarshaler, CustomMarshalers, Version=2.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
@@ -101,7 +101,7 @@ public interface CddbURLTree : ICddbURLTree
 {
 }
 
-    [ComImport, Guid("32ac8ba4-4c68-4ce0-8f3e-4f6b01d87f23"), TypeLibType((short) 4160)]
+    [ComImport, Guid("32ac8ba4-4c68-4ce0-8f3e-4f6b01d87f23"), TypeLibType(TypeLibTypeFlags.FDual | TypeLibTypeFlags.FDispatchable)]
 public interface ICddbURLManager
 {
         [return: MarshalAs(UnmanagedType.Interface)]
@@ -147,7 +147,7 @@ public interface CddbURLManager : ICddbURLManager
 {
 }
 
-    [ComImport, Guid("1e6b7a6e-6fc2-48b5-9a0d-ec4f0647d8e5"), TypeLibType((short) 4160)]
+    [ComImport, Guid("1e6b7a6e-6fc2-48b5-9a0d-ec4f0647d8e5"), TypeLibType(TypeLibTypeFlags.FDual | TypeLibTypeFlags.FDispatchable)]
 public interface ICddbDisc
 {
 }

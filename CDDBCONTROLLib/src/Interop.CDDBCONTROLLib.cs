@@ -11,7 +11,7 @@ namespace CDDBCONTROLLib
     /// member forwards to the native object, so the method bodies stay extern and the DispIds must
     /// match the type library.
     /// </summary>
-    [ComImport, Guid("8b67bd61-1238-11d3-8f9d-00c04f4c3b9f"), ClassInterface((short) 0), TypeLibType((short) 2)]
+    [ComImport, Guid("8b67bd61-1238-11d3-8f9d-00c04f4c3b9f"), ClassInterface(ClassInterfaceType.None), TypeLibType(TypeLibTypeFlags.FCanCreate)]
 public class CddbTracksClass : ICddbTracks, CddbTracks, IEnumerable
 {
         /// <summary>
@@ -32,7 +32,7 @@ public class CddbTracksClass : ICddbTracks, CddbTracks, IEnumerable
         public extern virtual IEnumerator GetEnumerator();
 }
 
-    [ComImport, Guid("3836a5bf-51b3-4b37-8e96-9d429c22183c"), TypeLibType((short) 2), ClassInterface((short) 0)]
+    [ComImport, Guid("3836a5bf-51b3-4b37-8e96-9d429c22183c"), TypeLibType(TypeLibTypeFlags.FCanCreate), ClassInterface(ClassInterfaceType.None)]
 public class CddbUIOptionsClass : ICddbUIOptions, CddbUIOptions
 {
         /// <summary>
@@ -47,7 +47,7 @@ public class CddbUIOptionsClass : ICddbUIOptions, CddbUIOptions
         public extern virtual void SetCurrent(CDDBUIFlags Flags);
 }
 
-    [ComImport, TypeLibType((short) 2), Guid("bbf37ba0-2f4f-11d3-b02f-00c04f4c0826"), ClassInterface((short) 0)]
+    [ComImport, TypeLibType(TypeLibTypeFlags.FCanCreate), Guid("bbf37ba0-2f4f-11d3-b02f-00c04f4c0826"), ClassInterface(ClassInterfaceType.None)]
 public class CddbURLClass : ICddbURL, CddbURL
 {
         /// <summary>
@@ -59,7 +59,7 @@ public class CddbURLClass : ICddbURL, CddbURL
         public extern virtual int IsPropertyCertified([In] CDDBProperty Property);
 }
 
-    [Guid("f5f6a23a-301b-11d3-b030-00c04f4c0826"), TypeLibType((short) 2), ComImport, ClassInterface((short) 0)]
+    [Guid("f5f6a23a-301b-11d3-b030-00c04f4c0826"), TypeLibType(TypeLibTypeFlags.FCanCreate), ComImport, ClassInterface(ClassInterfaceType.None)]
 public class CddbURLListClass : ICddbURLList, CddbURLList, IEnumerable
 {
         [MethodImpl(MethodImplOptions.InternalCall)]
@@ -84,7 +84,7 @@ public class CddbURLListClass : ICddbURLList, CddbURLList, IEnumerable
         public extern virtual IEnumerator GetEnumerator();
 }
 
-    [Guid("af1a9404-6ca9-11d3-b053-00c04f4c0826"), TypeLibType((short) 2), ComImport, ClassInterface((short) 0)]
+    [Guid("af1a9404-6ca9-11d3-b053-00c04f4c0826"), TypeLibType(TypeLibTypeFlags.FCanCreate), ComImport, ClassInterface(ClassInterfaceType.None)]
 public class CddbURLManagerClass : ICddbURLManager, CddbURLManager
 {
         /// <summary>
@@ -151,7 +151,7 @@ public class CddbURLManagerClass : ICddbURLManager, CddbURLManager
         public extern virtual void DeleteURL([In, MarshalAs(UnmanagedType.Interface)] CddbURL URL);
 }
 
-    [Guid("f5f6a23c-301b-11d3-b030-00c04f4c0826"), ClassInterface((short) 0), TypeLibType((short) 2), ComImport]
+    [Guid("f5f6a23c-301b-11d3-b030-00c04f4c0826"), ClassInterface(ClassInterfaceType.None), TypeLibType(TypeLibTypeFlags.FCanCreate), ComImport]
 public class CddbURLTreeClass : ICddbURLTree, CddbURLTree, IEnumerable
 {
         /// <summary>
