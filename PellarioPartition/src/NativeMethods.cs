@@ -5,7 +5,7 @@ namespace PellarioPartition
     /// <summary>
     /// Windows API imports.
     /// </summary>
-    public static class Module1
+    public static class NativeMethods
     {
         /// <summary>
         /// Nonzero on success.

@@ -31,7 +31,7 @@ namespace PellarioPartition
             {
                 // The handle is set back to null, so a second call closes nothing; the result of
                 // the close call is not checked.
-                Module1.CloseHandle(DiskHandle);
+                NativeMethods.CloseHandle(DiskHandle);
                 DiskHandle = null;
             }
             // Always returns 1, whether or not a handle was open.
