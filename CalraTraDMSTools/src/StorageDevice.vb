@@ -210,7 +210,7 @@ Public Class StorageDevice
    End Property
 
    Public Sub PrintPlaylists(ByVal WithPreview As Boolean)
-       Dim myRpt As CrystalDecisions.CrystalReports.Engine.ReportDocument = New CrystalDecisions.CrystalReports.Engine.ReportDocument()
+       Dim myRpt As CrystalDecisions.CrystalReports.Engine.ReportDocument
 
        myRpt = New CalraTra.DMSTools.AlbumListing()
        ' The report is bound to the current album collection.
